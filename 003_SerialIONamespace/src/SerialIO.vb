@@ -10,7 +10,7 @@ Public Class SerialIO
     ''' <summary>
     ''' Default is ACK followed by CR.
     ''' </summary>
-    Private ms_RepeatCommand As String = ControlChars.Ack & ControlChars.Cr
+    Private ms_RepeatCommand As String = Chr(6) & ControlChars.Cr
 
     Public Event ReceiveData(ByVal ReadData As String)
 
