@@ -7,6 +7,10 @@ Public Class cEncryption
 
     Private ms_Unencrypted As String
 
+    Shared Sub New()
+        ' Chr and Asc above 127 use the ANSI code page (1252), which .NET has only through this provider.
+        System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
+    End Sub
 
     Public Function Encrypt(ByVal vs_String As String) As String
 
