@@ -68,7 +68,8 @@ Module Program
             End Try
         Next
         For li_Index = 1 To 25
-            If vo_Test.GetAnswers(li_Index) IsNot Nothing Then Console.WriteLine("Answer" & li_Index & ": " & vo_Test.GetAnswers(li_Index))
+            Dim ls_Answer As String = vo_Test.GetAnswers(li_Index)
+            If ls_Answer IsNot Nothing Then Console.WriteLine("Answer" & li_Index & ": " & ls_Answer)
         Next
     End Sub
 End Module
