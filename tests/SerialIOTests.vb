@@ -38,6 +38,32 @@ Public Class SerialIOTests
     End Sub
 
     <Fact>
+    Public Sub ALineLongerThanTheReadTimeOutIsReceivedWhole()
+        Dim ls_Folder As String = Directory.CreateTempSubdirectory().FullName
+        Dim lo_Pair As Process = Process.Start("socat", {"pty,raw,echo=0,link=" & ls_Folder & "/port", "pty,raw,echo=0,link=" & ls_Folder & "/device"})
+        Dim lo_Port As New SerialIO With {.PortName = ls_Folder & "/port", .ReadTimeOut = 100, .NewLine = ControlChars.Cr}
+        Dim lo_Lines As New BlockingCollection(Of String)
+        AddHandler lo_Port.ReceiveData, Sub(ls_Line) lo_Lines.Add(ls_Line)
+        Try
+            Threading.SpinWait.SpinUntil(Function() File.Exists(ls_Folder & "/device"), 5000)
+            lo_Port.OpenPort()
+            Using lo_Device As New StreamWriter(ls_Folder & "/device") With {.AutoFlush = True}
+                lo_Device.Write("first half, ")
+                Threading.Thread.Sleep(1500)
+                lo_Device.Write("second half" & ControlChars.Cr)
+            End Using
+
+            Dim ls_Line As String = Nothing
+            Assert.True(lo_Lines.TryTake(ls_Line, 5000))
+            Assert.Equal("first half, second half", ls_Line)
+            lo_Port.ClosePort()
+        Finally
+            lo_Pair.Kill()
+            lo_Pair.WaitForExit()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OpenPortThrowsForAPortThatDoesNotExist()
         Dim lo_Port As New SerialIO With {.PortName = Path.Combine(Path.GetTempPath(), "no-such-port")}
 

@@ -164,7 +164,8 @@ Public Class SerialIO
 
         Catch ex As TimeoutException
             ex.Source = "ReadData"
-            Throw ex
+            ' Not rethrown: nothing can catch it on this worker thread, so it would end the process.
+            ' The part of the line read so far stays buffered, and the next DataReceived reads it.
         Finally
         End Try
     End Sub
