@@ -20,9 +20,9 @@ Module mRoutines
 
                 iKey = Asc(x)
                 'bitwise NOT
-                iKey = CType(Not iKey, UShort)
+                iKey = Not iKey
                 iKey = CType(iKey - 65280, UShort)
-                strNew = strNew & (Chr(iKey).ToString)
+                strNew = strNew & Chr(iKey)
 
             Next
 
@@ -53,9 +53,9 @@ Module mRoutines
 
                 iKey = Asc(x)
                 'bitwise NOT
-                iKey = CType(Not iKey, UShort)
+                iKey = Not iKey
                 iKey = CType(iKey - 65280, UShort)
-                strNew = strNew & (Chr(iKey).ToString)
+                strNew = strNew & Chr(iKey)
 
             Next
 
