@@ -118,8 +118,6 @@ Public Class cAllStoredInformation
     ReadOnly Property TestDate() As String
         '33 -40
         Get
-            Dim tempDate As String
-            tempDate = Mid(ConcatinatedData, 33, 8)
             ' Goes through the culture swap, so under en-CA this differs from the raw 8 characters
             ' at 33-40.
             TestDate = ReturnDateBasedOnCulture(Mid(ConcatinatedData, 33, 8))
@@ -136,15 +134,13 @@ Public Class cAllStoredInformation
         Get
             Dim ldt_tempDate As Date
             Dim ldt_tempTime As Date
-            Dim ls_TestDateTime As String
             ldt_tempDate = CDate(TestDate)
             ldt_tempTime = CDate(TestTime)
 
             ' CDate parses both strings with the current culture and throws InvalidCastException
             ' when either does not parse. Nothing separates the two parts: 15 March 2024 at 14:05
             ' gives "24031514:05".
-            ls_TestDateTime = Format(ldt_tempDate, "yyMMdd") & Format(ldt_tempTime, "HH:mm")
-            TestDateTime = ls_TestDateTime
+            TestDateTime = Format(ldt_tempDate, "yyMMdd") & Format(ldt_tempTime, "HH:mm")
         End Get
     End Property
     ReadOnly Property CalibrationDate() As String
